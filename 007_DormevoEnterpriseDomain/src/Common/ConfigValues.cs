@@ -8,7 +8,7 @@ using Microsoft.Win32;
 namespace Dormevo.Enterprise.Domain.Common
 {
 	/// <summary>
-	/// This class contains the values retrieved from Config.bin file.  Values are loaded the first time any of them is accessed.
+	/// This class contains the values retrieved from config.bin file.  Values are loaded the first time any of them is accessed.
 	/// </summary>
 	public class ConfigValues
 	{
@@ -16,7 +16,7 @@ namespace Dormevo.Enterprise.Domain.Common
 		private const string REGISTRY_LOCATION = @"SOFTWARE\Dormevo\WebServices\Install";
 		private const string REGISTRY_VALUE    = @"DestinationPath";
 
-		private const string FILE_NAME = "Config.bin";
+		private const string FILE_NAME = "config.bin";
 		private const string ENCRYPTION_KEY	= "ENCRYPTION_KEY_PLACEHOLDER";
 
 		private static ConfigValues m_Instance;
@@ -102,7 +102,7 @@ namespace Dormevo.Enterprise.Domain.Common
 							if( registryVal != null )
 							{
                                 // Trailing backslashes are dropped so exactly one separator is
-                                // added. Both "D:\App\" and "D:\App" give "D:\App\Config.bin".
+                                // added. Both "D:\App\" and "D:\App" give "D:\App\config.bin".
                                 m_ConfigFile = registryVal.ToString().TrimEnd(@"\".ToCharArray()) + @"\" + FILE_NAME;
 							}
 						}

@@ -1,0 +1,17 @@
+#!/usr/bin/env bash
+# Starts one program: scripts/start.sh licensenet | dormevotools [ARGUMENTS...]
+set -euo pipefail
+cd "$(dirname "$0")/.."
+export MONO_IOMAP=all
+display=()
+[ -n "${DISPLAY:-}" ] || display=(xvfb-run -a)
+program=${1:?usage: scripts/start.sh licensenet|dormevotools [ARGUMENTS...]}
+shift
+case "$program" in
+    licensenet) exec "${display[@]}" mono 004_LicenseNET/src/bin/Debug/LicenseNET.exe "$@" ;;
+    dormevotools)
+        [ -n "${DORMEVO_HOME:-}" ] || DORMEVO_HOME=run/server
+        bash stubs/installer/register.sh "$DORMEVO_HOME"
+        exec "${display[@]}" mono 003_DormevoTools/src/bin/Debug/DormevoTools.exe "$@" ;;
+    *) echo "unknown program: $program" >&2; exit 2 ;;
+esac
