@@ -307,7 +307,7 @@ namespace SqlServerStandIn
         private void RunBatch(string sql, Dictionary<string, object> parameters, TokenWriter t, byte doneToken)
         {
             Match m;
-            string text = sql.Trim().TrimEnd(';').Trim();
+            string text = string.Join("\n", sql.Split('\n').Where(line => !line.TrimStart().StartsWith("--"))).Trim().TrimEnd(';').Trim();
             if ((m = Regex.Match(text, @"^use\s+\[?([^\]\s;]+)\]?$", Options)).Success) { Use(m.Groups[1].Value, t); t.DoneToken(doneToken, TokenWriter.DoneMore, 0, 0); return; }
             if ((m = Regex.Match(text, @"^create\s+database\s+\[?([^\]\s;]+)\]?$", Options)).Success) { CreateDatabase(m.Groups[1].Value); t.DoneToken(doneToken, TokenWriter.DoneMore, 0, 0); return; }
             if ((m = Regex.Match(text, @"^drop\s+database\s+\[?([^\]\s;]+)\]?$", Options)).Success) { DropDatabase(m.Groups[1].Value); t.DoneToken(doneToken, TokenWriter.DoneMore, 0, 0); return; }
@@ -323,7 +323,7 @@ namespace SqlServerStandIn
                 if (chosen.Trim() != "") RunBatch(chosen, parameters, t, doneToken);
                 return;
             }
-            foreach (string statement in Statements(sql))
+            foreach (string statement in SplitTopLevel(text, ';').Select(s => s.Trim()).Where(s => s != ""))
                 RunStatement(statement, parameters, t, doneToken);
         }
 
@@ -502,13 +502,6 @@ namespace SqlServerStandIn
             }
             parts.Add(current.ToString());
             return parts;
-        }
-
-        /// <summary>The statements of a script: separated by semicolons, comment lines dropped.</summary>
-        private static IEnumerable<string> Statements(string sql)
-        {
-            string text = string.Join("\n", sql.Split('\n').Where(line => !line.TrimStart().StartsWith("--")));
-            return SplitTopLevel(text, ';').Select(s => s.Trim()).Where(s => s != "");
         }
 
         #endregion
