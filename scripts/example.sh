@@ -1,0 +1,8 @@
+#!/usr/bin/env bash
+# Builds and runs scripts/example.cs (the SQL Server stand-in must be running on 127.0.0.1:1433).
+set -euo pipefail
+cd "$(dirname "$0")/.."
+bin=006_DormevoControls/src/bin/Debug
+cp 002_InstallerAction/src/bin/Debug/InstallerAction.dll "$bin/"
+mcs -out:"$bin/Example.exe" -r:System.Data -r:"$bin/Dormevo.Controls.dll" -r:"$bin/InstallerAction.dll" scripts/example.cs
+mono "$bin/Example.exe"
