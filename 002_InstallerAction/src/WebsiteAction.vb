@@ -39,7 +39,8 @@ Public Class WebsiteAction
 
     Public Sub AddWebsite(ByVal name As String, ByVal port As String, ByVal path As String)
         Dim scriptPath As String = ExpandScript("MakeWebsite")
-        RunScript("""" & scriptPath & """ -r """ & StripQuotes(path) & """ -t """ & StripQuotes(name) & """ -o """ & StripQuotes(port) & """")
+        ' A trailing backslash before the closing quote would escape it on the command line.
+        RunScript("""" & scriptPath & """ -r """ & StripQuotes(path).TrimEnd("\"c) & """ -t """ & StripQuotes(name) & """ -o """ & StripQuotes(port) & """")
         File.Delete(scriptPath)
         'Run the script to add Anonymous access
         Dim GlobalScriptPath As String = GlobalScriptFolder()
@@ -97,13 +98,14 @@ Public Class WebsiteAction
         Try
             Dim listScriptPath As String = ExpandScript("ListWebsite")
             batPath = BuildBatFile(listScriptPath)
+            ' Set before the start, so the Finally block deletes a real path even when the start fails.
+            logPath = batPath.Replace(".bat", ".log")
 
             Dim psi As New ProcessStartInfo
             psi.FileName = batPath
             psi.CreateNoWindow = False
             psi.WindowStyle = ProcessWindowStyle.Hidden
             Process.Start(psi).WaitForExit(10000)
-            logPath = batPath.Replace(".bat", ".log")
             Dim reader As StreamReader = File.OpenText(logPath)
             Dim line As String = reader.ReadLine
             Dim pair As String()
