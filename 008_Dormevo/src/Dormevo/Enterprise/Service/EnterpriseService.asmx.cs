@@ -10,7 +10,6 @@ using System.Security.Cryptography;
 using Dormevo.Enterprise.Domain;
 using Dormevo.Enterprise.Domain.Common;
 using Dormevo.Enterprise.SoapExceptions;
-using Dormevo.Enterprise.CommonData;
 
 namespace Dormevo.Enterprise.Service 
 {
@@ -280,14 +279,24 @@ namespace Dormevo.Enterprise.Service
         private bool ValidKey(string key)
         {
             IFormatProvider format = new CultureInfo("en-US", false);
-            string val = Dormevo.Utility.Encryption.CustomEncryption.DecryptString(key, "ENCRYPTION_KEY_PLACEHOLDER");
-            int dateLength = this.GetIntlInteger(val.Substring(0, 4));
-            int macAddressLength = this.GetIntlInteger(val.Substring(4, 4));
-            int acctIdLength = this.GetIntlInteger(val.Substring(8, 4));
-            string dateValue = val.Substring(12, dateLength);
-            string macValue = val.Substring(12+dateLength, macAddressLength);
-            this.AccountId = val.Substring(12+dateLength+macAddressLength, acctIdLength);
-            DateTime date = DateTime.Parse(dateValue,format);
+            string macValue;
+            DateTime date;
+            // A key that does not decrypt or parse is an invalid key, not a server error.
+            try
+            {
+                string val = Dormevo.Utility.Encryption.CustomEncryption.DecryptString(key, "ENCRYPTION_KEY_PLACEHOLDER");
+                int dateLength = this.GetIntlInteger(val.Substring(0, 4));
+                int macAddressLength = this.GetIntlInteger(val.Substring(4, 4));
+                int acctIdLength = this.GetIntlInteger(val.Substring(8, 4));
+                string dateValue = val.Substring(12, dateLength);
+                macValue = val.Substring(12+dateLength, macAddressLength);
+                this.AccountId = val.Substring(12+dateLength+macAddressLength, acctIdLength);
+                date = DateTime.Parse(dateValue,format);
+            }
+            catch (Exception)
+            {
+                return false;
+            }
             TimeSpan ts = DateTime.UtcNow.Subtract(date);
             if(ts.TotalMinutes >= -30 && ts.TotalMinutes <=30)
                 return ConfigValues.ValidMachine(macValue);
