@@ -30,7 +30,6 @@ if [ -n "${DISPLAY:-}" ]; then
     "${install[@]}"
     "${tools[@]}"
 else
-    command -v xdotool > /dev/null || DEBIAN_FRONTEND=noninteractive apt-get install -y xdotool > /dev/null
     xvfb-run -a bash -c 'while sleep 0.5; do xdotool key Return 2> /dev/null; done & trap "kill $!" EXIT; "$@"' _ bash -c "$(printf '%q ' "${install[@]}") && $(printf '%q ' "${tools[@]}")"
 fi
 echo "Server side installed in $run"

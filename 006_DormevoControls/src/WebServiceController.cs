@@ -55,11 +55,12 @@ namespace Dormevo.Controls
 		}
 
 		/// <summary>
-		/// Loads the appointments from start to end (whole days) and raises DataUpdated.
+		/// Loads the appointments of the whole days from start to end, as ScheduleDomainController
+		/// does (the service takes its range as given), and raises DataUpdated.
 		/// </summary>
 		public void FillAppointments(DateTime startDate, DateTime endDate)
 		{
-			m_DataSource = Call(service => service.GetScheduleDateRange(CreateKey(), startDate, endDate));
+			m_DataSource = Call(service => service.GetScheduleDateRange(CreateKey(), startDate.Date, endDate.Date.AddDays(1)));
 			if (DataUpdated != null)
 			{
 				DataUpdated(this, EventArgs.Empty);
