@@ -8,6 +8,7 @@ using System.Web.Services.Protocols;
 using Dormevo.Objects;
 using Dormevo.Controls;
 using Dormevo.Controls.Exceptions;
+using WebServiceClientTest;
 
 namespace WebServiceClientTestCSharp
 {
