@@ -1,11 +1,11 @@
 #!/usr/bin/env bash
-# Starts one program: scripts/start.sh licensenet | dormevotools [ARGUMENTS...]
+# Starts one program: scripts/start.sh licensenet | dormevotools | client | client-cs [ARGUMENTS...]
 set -euo pipefail
 cd "$(dirname "$0")/.."
 export MONO_IOMAP=all
 display=()
 [ -n "${DISPLAY:-}" ] || display=(xvfb-run -a)
-program=${1:?usage: scripts/start.sh licensenet|dormevotools [ARGUMENTS...]}
+program=${1:?usage: scripts/start.sh licensenet|dormevotools|client|client-cs [ARGUMENTS...]}
 shift
 case "$program" in
     licensenet) exec "${display[@]}" mono 004_LicenseNET/src/bin/Debug/LicenseNET.exe "$@" ;;
@@ -13,5 +13,7 @@ case "$program" in
         [ -n "${DORMEVO_HOME:-}" ] || DORMEVO_HOME=run/server
         bash stubs/installer/register.sh "$DORMEVO_HOME"
         exec "${display[@]}" mono 003_DormevoTools/src/bin/Debug/DormevoTools.exe "$@" ;;
+    client) exec "${display[@]}" mono 001_WebServiceClientTest/src/bin/Debug/WebServiceClientTest.exe "$@" ;;
+    client-cs) exec "${display[@]}" mono 010_WebServiceClientTestCSharp/src/bin/Debug/WebServiceClientTestCSharp.exe "$@" ;;
     *) echo "unknown program: $program" >&2; exit 2 ;;
 esac
