@@ -2,6 +2,7 @@
 # Starts one program: scripts/start.sh licensenet | dormevotools | client | client-cs [ARGUMENTS...]
 set -euo pipefail
 cd "$(dirname "$0")/.."
+bash scripts/setup.sh > /dev/null
 export MONO_IOMAP=all
 display=()
 [ -n "${DISPLAY:-}" ] || display=(xvfb-run -a)
