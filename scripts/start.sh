@@ -11,8 +11,7 @@ shift
 case "$program" in
     licensenet) exec "${display[@]}" mono 004_LicenseNET/src/bin/Debug/LicenseNET.exe "$@" ;;
     dormevotools)
-        [ -n "${DORMEVO_HOME:-}" ] || DORMEVO_HOME=run/server
-        bash stubs/installer/register.sh "$DORMEVO_HOME"
+        bash stubs/installer/register.sh "${DORMEVO_RUN:-run}/server"
         exec "${display[@]}" mono 003_DormevoTools/src/bin/Debug/DormevoTools.exe "$@" ;;
     client) exec "${display[@]}" mono 001_WebServiceClientTest/src/bin/Debug/WebServiceClientTest.exe "$@" ;;
     client-cs) exec "${display[@]}" mono 010_WebServiceClientTestCSharp/src/bin/Debug/WebServiceClientTestCSharp.exe "$@" ;;
