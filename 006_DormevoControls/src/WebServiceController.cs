@@ -112,9 +112,12 @@ namespace Dormevo.Controls
 		/// </summary>
 		internal string CreateKey()
 		{
-			string date = DateTime.UtcNow.ToString(new CultureInfo("en-US", false));
-			string machine = Environment.MachineName;
-			string account = m_AccountId ?? "";
+			return CreateKey(DateTime.UtcNow, Environment.MachineName, m_AccountId ?? "");
+		}
+
+		internal static string CreateKey(DateTime utc, string machine, string account)
+		{
+			string date = utc.ToString(new CultureInfo("en-US", false));
 			string key = date.Length.ToString("0000") + machine.Length.ToString("0000") + account.Length.ToString("0000") + date + machine + account;
 			return CustomEncryption.EncryptString(key, "ENCRYPTION_KEY_PLACEHOLDER");
 		}

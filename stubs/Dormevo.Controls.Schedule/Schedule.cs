@@ -115,10 +115,15 @@ namespace Dormevo.Controls
             return new Rectangle(x, y, ColumnWidth - 1, Math.Max(HourHeight / 2, (int)((to - from).TotalHours * HourHeight)));
         }
 
+        private Rectangle Box(Appointment appointment)
+        {
+            return Box(appointment.Start, appointment.Start.TimeOfDay, appointment.End - appointment.Start.Date);
+        }
+
         private Appointment AppointmentAt(Point point)
         {
             foreach (Appointment appointment in m_Appointments)
-                if (Box(appointment.Start, appointment.Start.TimeOfDay, appointment.End - appointment.Start.Date).Contains(point))
+                if (Box(appointment).Contains(point))
                     return appointment;
             return null;
         }
@@ -150,7 +155,7 @@ namespace Dormevo.Controls
                 }
                 foreach (Appointment appointment in m_Appointments)
                 {
-                    Rectangle box = Box(appointment.Start, appointment.Start.TimeOfDay, appointment.End - appointment.Start.Date);
+                    Rectangle box = Box(appointment);
                     using (Brush back = new SolidBrush(appointment.Appearance.BackColor2))
                         g.FillRectangle(back, box);
                     g.DrawRectangle(appointment == m_Selected ? Pens.Black : grid, box);

@@ -15,8 +15,6 @@ namespace Dormevo.Utility.Encryption
     {
         private readonly byte[] m_Key;
 
-        internal byte[] Key { get { return m_Key; } }
-
         public FileEncryption(string key)
         {
             using (SHA256 sha = SHA256.Create())
@@ -25,57 +23,57 @@ namespace Dormevo.Utility.Encryption
 
         public void EncryptFile(string sourcePath, string targetPath)
         {
-            byte[] plain = File.ReadAllBytes(sourcePath);
-            using (Aes aes = Aes.Create())
-            using (FileStream target = File.Create(targetPath))
-            {
-                aes.Key = m_Key;
-                aes.GenerateIV();
-                target.Write(aes.IV, 0, aes.IV.Length);
-                using (CryptoStream crypt = new CryptoStream(target, aes.CreateEncryptor(), CryptoStreamMode.Write))
-                    crypt.Write(plain, 0, plain.Length);
-            }
+            File.WriteAllBytes(targetPath, Encrypt(File.ReadAllBytes(sourcePath)));
         }
 
         /// <summary>
-        /// Returns the decrypted text; a file written with another key throws CryptographicException.
+        /// Returns the decrypted text (without a byte order mark); a file written with another key
+        /// throws CryptographicException.
         /// </summary>
         public string DecryptFile(string path)
         {
+            using (StreamReader reader = new StreamReader(new MemoryStream(Decrypt(File.ReadAllBytes(path))), Encoding.UTF8))
+                return reader.ReadToEnd();
+        }
+
+        /// <summary>A random IV followed by the cipher text.</summary>
+        internal byte[] Encrypt(byte[] plain)
+        {
             using (Aes aes = Aes.Create())
-            using (FileStream source = File.OpenRead(path))
             {
-                byte[] iv = new byte[aes.BlockSize / 8];
-                if (source.Read(iv, 0, iv.Length) != iv.Length)
-                    throw new CryptographicException("The file is not encrypted.");
+                aes.Key = m_Key;
+                aes.GenerateIV();
+                byte[] cipher = aes.CreateEncryptor().TransformFinalBlock(plain, 0, plain.Length);
+                byte[] all = new byte[aes.IV.Length + cipher.Length];
+                Buffer.BlockCopy(aes.IV, 0, all, 0, aes.IV.Length);
+                Buffer.BlockCopy(cipher, 0, all, aes.IV.Length, cipher.Length);
+                return all;
+            }
+        }
+
+        internal byte[] Decrypt(byte[] all)
+        {
+            using (Aes aes = Aes.Create())
+            {
+                int ivLength = aes.BlockSize / 8;
+                if (all.Length <= ivLength) throw new CryptographicException("The data is not encrypted.");
+                byte[] iv = new byte[ivLength];
+                Buffer.BlockCopy(all, 0, iv, 0, ivLength);
                 aes.Key = m_Key;
                 aes.IV = iv;
-                using (CryptoStream crypt = new CryptoStream(source, aes.CreateDecryptor(), CryptoStreamMode.Read))
-                using (StreamReader reader = new StreamReader(crypt, Encoding.UTF8))
-                    return reader.ReadToEnd();
+                return aes.CreateDecryptor().TransformFinalBlock(all, ivLength, all.Length - ivLength);
             }
         }
     }
 
     /// <summary>
-    /// Encrypts a string with AES, the key being the SHA-256 hash of the key text; the result is
-    /// the base-64 text of a random IV followed by the cipher text.
+    /// Encrypts a string as FileEncryption does a file; the result is base-64 text.
     /// </summary>
     public class CustomEncryption
     {
         public static string EncryptString(string text, string key)
         {
-            using (Aes aes = Aes.Create())
-            {
-                aes.Key = new FileEncryption(key).Key;
-                aes.GenerateIV();
-                byte[] plain = Encoding.UTF8.GetBytes(text);
-                byte[] cipher = aes.CreateEncryptor().TransformFinalBlock(plain, 0, plain.Length);
-                byte[] all = new byte[aes.IV.Length + cipher.Length];
-                Buffer.BlockCopy(aes.IV, 0, all, 0, aes.IV.Length);
-                Buffer.BlockCopy(cipher, 0, all, aes.IV.Length, cipher.Length);
-                return Convert.ToBase64String(all);
-            }
+            return Convert.ToBase64String(new FileEncryption(key).Encrypt(Encoding.UTF8.GetBytes(text)));
         }
 
         /// <summary>
@@ -84,17 +82,7 @@ namespace Dormevo.Utility.Encryption
         /// </summary>
         public static string DecryptString(string text, string key)
         {
-            byte[] all = Convert.FromBase64String(text ?? "");
-            using (Aes aes = Aes.Create())
-            {
-                int ivLength = aes.BlockSize / 8;
-                if (all.Length <= ivLength) throw new CryptographicException("The text is not encrypted.");
-                byte[] iv = new byte[ivLength];
-                Buffer.BlockCopy(all, 0, iv, 0, ivLength);
-                aes.Key = new FileEncryption(key).Key;
-                aes.IV = iv;
-                return Encoding.UTF8.GetString(aes.CreateDecryptor().TransformFinalBlock(all, ivLength, all.Length - ivLength));
-            }
+            return Encoding.UTF8.GetString(new FileEncryption(key).Decrypt(Convert.FromBase64String(text ?? "")));
         }
     }
 

@@ -1,11 +1,9 @@
 using System;
 using System.Data;
-using System.Globalization;
 using System.Linq;
 using System.Web.Services.Protocols;
 using Dormevo.Controls;
 using Dormevo.Controls.Exceptions;
-using Dormevo.Utility.Encryption;
 using Xunit;
 
 namespace Dormevo.Tests
@@ -30,13 +28,6 @@ namespace Dormevo.Tests
         [SoapDocumentMethod("http://tempuri.org/UpdateCategories")] public void UpdateCategories(string key, DataSet ds) { Invoke("UpdateCategories", new object[] { key, ds }); }
         [SoapDocumentMethod("http://tempuri.org/GetAccountsByAccountId")] public DataSet GetAccountsByAccountId(string key, string accountId, string password) { return Get("GetAccountsByAccountId", key, accountId, password); }
         [SoapDocumentMethod("http://tempuri.org/GetAccountsByLogin")] public DataSet GetAccountsByLogin(string key, string name, string password) { return Get("GetAccountsByLogin", key, name, password); }
-
-        /// <summary>A key as ValidKey reads it, for any date, machine and account.</summary>
-        public static string Key(DateTime utc, string machine, string account)
-        {
-            string date = utc.ToString(new CultureInfo("en-US", false));
-            return CustomEncryption.EncryptString(date.Length.ToString("0000") + machine.Length.ToString("0000") + account.Length.ToString("0000") + date + machine + account, "ENCRYPTION_KEY_PLACEHOLDER");
-        }
     }
 
     /// <summary>Through the service as the MeldaLix web application runs it (the test command starts the server side).</summary>
@@ -113,13 +104,13 @@ namespace Dormevo.Tests
         [Fact]
         public void KeysThatDoNotDecryptAreOutOfTimeOrNameAnotherMachineAreLicenceFaults()
         {
-            foreach (string key in new[] { "not a key", ServiceClient.Key(DateTime.UtcNow.AddMinutes(-31), Environment.MachineName, Controller.AccountId),
-                ServiceClient.Key(DateTime.UtcNow.AddMinutes(31), Environment.MachineName, Controller.AccountId), ServiceClient.Key(DateTime.UtcNow, "unlisted-machine", Controller.AccountId) })
+            foreach (string key in new[] { "not a key", WebServiceController.CreateKey(DateTime.UtcNow.AddMinutes(-31), Environment.MachineName, Controller.AccountId),
+                WebServiceController.CreateKey(DateTime.UtcNow.AddMinutes(31), Environment.MachineName, Controller.AccountId), WebServiceController.CreateKey(DateTime.UtcNow, "unlisted-machine", Controller.AccountId) })
             {
                 SoapException fault = Assert.Throws<SoapException>(() => Service.GetSchedule(key));
                 Assert.Contains("License Error. The key supplied is invalid", fault.Message);
             }
-            Assert.NotNull(Service.GetSchedule(ServiceClient.Key(DateTime.UtcNow.AddMinutes(-29), Environment.MachineName, Controller.AccountId)));
+            Assert.NotNull(Service.GetSchedule(WebServiceController.CreateKey(DateTime.UtcNow.AddMinutes(-29), Environment.MachineName, Controller.AccountId)));
         }
 
         [Fact]

@@ -48,24 +48,26 @@ namespace Dormevo.Enterprise.Domain.Framework
 
 		internal static void SetConnections(IDbDataAdapter da, IDbConnection conn)
 		{
-			foreach (IDbCommand command in new IDbCommand[] { da.SelectCommand, da.InsertCommand, da.UpdateCommand, da.DeleteCommand })
+			foreach (IDbCommand command in Commands(da))
 			{
-				if (command != null)
-				{
-					command.Connection = conn;
-				}
+				command.Connection = conn;
 			}
 		}
 
 		internal static void SetTransaction(IDbDataAdapter da, IDbTransaction trans)
 		{
-			foreach (IDbCommand command in new IDbCommand[] { da.SelectCommand, da.InsertCommand, da.UpdateCommand, da.DeleteCommand })
+			foreach (IDbCommand command in Commands(da))
 			{
-				if (command != null)
-				{
-					command.Transaction = trans;
-				}
+				command.Transaction = trans;
 			}
+		}
+
+		/// <summary>
+		/// The adapter's commands that are set.
+		/// </summary>
+		private static IDbCommand[] Commands(IDbDataAdapter da)
+		{
+			return Array.FindAll(new IDbCommand[] { da.SelectCommand, da.InsertCommand, da.UpdateCommand, da.DeleteCommand }, command => command != null);
 		}
 
 		/// <summary>
