@@ -59,7 +59,10 @@ Public Class AccountForm
         ' get all accounts
         ScheduleController1.WebServiceURL = URL
         ScheduleController1.AccountId = AccountId
-        AccountDataset = ScheduleController1.GetAccounts("", "admin", "password")
+        ' The administrator login is a setting of the running program: appSettings AdminLogin and
+        ' AdminPassword in its .exe.config.
+        Dim settings As KeyValueConfigurationCollection = ConfigurationManager.OpenExeConfiguration(ConfigurationUserLevel.None).AppSettings.Settings
+        AccountDataset = ScheduleController1.GetAccounts("", settings("AdminLogin").Value, settings("AdminPassword").Value)
         lvwAccount.Items.Clear()
         ' The result must hold an "account" table with account_guid, name, password, notes and
         ' date_added columns.
@@ -68,8 +71,8 @@ Public Class AccountForm
         For Each dr In AccountDataTable.Rows
             LoadRow(dr)
         Next
-        If lvwAccount.SelectedItems.Count > 0 Then
-            lvwAccount.SelectedItems(0).Selected = True
+        If lvwAccount.Items.Count > 0 Then
+            lvwAccount.Items(0).Selected = True
         End If
     End Sub
 

@@ -49,9 +49,9 @@ Public Class MainForm
                 SetupURL()
             End Try
 
-            ' Seven days allows a full week to be selected. ResetDateRange then snaps it to
-            ' Sunday–Saturday and loads it.
-            MonthCalendar1.MaxSelectionCount = 7
+            ' 31 days allows the whole month of the Month view to be selected. ResetDateRange
+            ' snaps a chosen date to Sunday–Saturday and loads it.
+            MonthCalendar1.MaxSelectionCount = 31
             MonthCalendar1.SelectionStart = Now()
             ResetDateRange()
         Catch ex As Exception
@@ -197,7 +197,7 @@ Public Class MainForm
             Select Case Viewmode
                 Case ViewmodeConstants.Day
                     startDate = MonthCalendar1.SelectionStart
-                    endDate = MonthCalendar1.SelectionEnd
+                    endDate = MonthCalendar1.SelectionStart
                     Schedule1.ViewMode = Schedule.ViewModeConstants.DayView
                     Schedule1.HeaderDateFormat = "dddd MMM dd, yyyy"
                     RefreshDate(startDate, endDate)

@@ -171,10 +171,11 @@ Imports System.Timers
             dbPwd = DecryptString(reader.ReadLine.Replace("value4=", ""))
             reader.Close()
         End If
-        If dbName = "" Then
+        ' Without install.config no database or website is on record, so only the files are removed.
+        If dbName = "" AndAlso File.Exists(installPath) Then
             Throw New ApplicationException("The database name cannot be blank! Operation aborted!")
         End If
-        If sitename = "" Then
+        If sitename = "" AndAlso File.Exists(installPath) Then
             Throw New ApplicationException("The website name cannot be blank! Operation aborted!")
         End If
         If System.IO.File.Exists(installPath) Then
@@ -184,7 +185,7 @@ Imports System.Timers
             System.IO.File.Delete(SitePath & "bin\connection.xml")
         End If
 
-        If MsgBox("Do you wish to remove the database '" & dbName & "' and the website '" & sitename & "'?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Delete?") = MsgBoxResult.Yes Then
+        If dbName <> "" AndAlso MsgBox("Do you wish to remove the database '" & dbName & "' and the website '" & sitename & "'?", MsgBoxStyle.YesNo Or MsgBoxStyle.Question, "Delete?") = MsgBoxResult.Yes Then
             'To remove db/ website the u/name and pwd must be used
             SetupConnection(dbUser, dbPwd)
             Dim da As DatabaseAction = New DatabaseAction(SqlConnection1)

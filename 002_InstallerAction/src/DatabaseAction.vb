@@ -45,6 +45,7 @@ Public Class DatabaseAction
                 line = reader.ReadLine()
                 lineCount += 1
             End While
+            reader.Close()
 
             result = sb.ToString
 
@@ -87,6 +88,9 @@ Public Class DatabaseAction
                 line = reader.ReadLine()
                 lineCount += 1
             End While
+            reader.Close()
+            ' The last batch needs no go line after it.
+            If sb.ToString.Trim <> "" Then sql.Add(sb.ToString)
 
         Catch ex As Exception
             MsgBox("In GetSQL: " & ex.Message)
@@ -101,8 +105,8 @@ Public Class DatabaseAction
     Private Sub ExecuteSql(ByVal DatabaseName As String, ByVal Sql As String)
         Dim SqlCmd As New SqlCommand(Sql, SqlConnection)
         SqlCmd.Connection.Open()
-        SqlCmd.Connection.ChangeDatabase(DatabaseName)
         Try
+            SqlCmd.Connection.ChangeDatabase(DatabaseName)
             SqlCmd.ExecuteNonQuery()
         Finally
             SqlCmd.Connection.Close()

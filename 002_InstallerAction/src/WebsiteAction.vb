@@ -95,6 +95,7 @@ Public Class WebsiteAction
         Dim batPath As String = ""
         Dim logPath As String = ""
         Dim sites As Hashtable = New Hashtable
+        Dim reader As StreamReader = Nothing
         Try
             Dim listScriptPath As String = ExpandScript("ListWebsite")
             batPath = BuildBatFile(listScriptPath)
@@ -106,23 +107,24 @@ Public Class WebsiteAction
             psi.CreateNoWindow = False
             psi.WindowStyle = ProcessWindowStyle.Hidden
             Process.Start(psi).WaitForExit(10000)
-            Dim reader As StreamReader = File.OpenText(logPath)
+            reader = File.OpenText(logPath)
             Dim line As String = reader.ReadLine
             Dim pair As String()
             While Not line Is Nothing
                 If line.StartsWith("WWW Site:") Then
                     line = line.Replace("WWW Site:", "")
-                    pair = line.Split("-"c)
-                    If Not sites.Contains(pair(1).Trim) Then
+                    ' Split at the first hyphen only, so a site name may hold hyphens.
+                    pair = line.Split("-".ToCharArray, 2)
+                    If pair.Length = 2 AndAlso Not sites.Contains(pair(1).Trim) Then
                         sites.Add(pair(1).Trim, pair(0).Trim)
                     End If
                 End If
                 line = reader.ReadLine
             End While
-            reader.Close()
         Catch ex As Exception
             MsgBox(ex.ToString)
         Finally
+            If Not reader Is Nothing Then reader.Close()
             File.Delete(batPath)
             File.Delete(logPath)
         End Try
@@ -141,6 +143,7 @@ Public Class WebsiteAction
 
     Private Function BuildBatFile(ByVal scriptFile As String) As String
         Dim batFile As String = System.IO.Path.GetTempFileName
+        File.Delete(batFile)
         batFile = batFile.Replace(".tmp", ".bat")
         Dim logFile As String = batFile.Replace(".bat", ".log")
         If File.Exists(logFile) Then

@@ -329,7 +329,8 @@ namespace WebServiceClientTestCSharp
                 }
 
                 //Setup calendar defaults
-                MonthCalendar1.MaxSelectionCount = 7;
+                // 31 days allows the whole month of the Month view to be selected.
+                MonthCalendar1.MaxSelectionCount = 31;
                 // The selection starts at today and is then widened to its week by ResetDateRange.
                 MonthCalendar1.SelectionStart = DateTime.Now;
 
@@ -550,7 +551,7 @@ namespace WebServiceClientTestCSharp
                 {
                     case ViewmodeConstants.Day:
                         startDate = MonthCalendar1.SelectionStart;
-                        endDate = MonthCalendar1.SelectionEnd;
+                        endDate = MonthCalendar1.SelectionStart;
                         Schedule1.ViewMode = Dormevo.Controls.Schedule.ViewModeConstants.Vertical;
                         Schedule1.HeaderDateFormat = "dddd MMM dd, yyyy";
                         RefreshDate(startDate, endDate);

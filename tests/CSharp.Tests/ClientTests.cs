@@ -112,6 +112,11 @@ namespace Dormevo.Tests
                         Assert.Equal(view.Item3, form.Schedule1.MaxDate);
                     }
                     Assert.Equal(Schedule.ViewModeConstants.Month_Horizontal, form.Schedule1.ViewMode);
+                    Assert.Equal(new DateTime(2025, 1, 1), form.MonthCalendar1.SelectionStart);
+                    Assert.Equal(new DateTime(2025, 1, 31), form.MonthCalendar1.SelectionEnd);
+                    form.MonthCalendar1.SetSelectionRange(new DateTime(2025, 1, 5), new DateTime(2025, 1, 11));
+                    form.menuViewDay.PerformClick();
+                    Assert.Equal(new DateTime(2025, 1, 5), form.Schedule1.MaxDate);
                 }
             });
         }

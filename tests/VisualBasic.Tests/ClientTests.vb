@@ -108,6 +108,11 @@ Public Class ClientTests
                                Next
                                Assert.Equal(Schedule.ViewModeConstants.MonthView, form.Schedule1.ViewMode)
                                Assert.False(form.menuViewWeek.Checked)
+                               Assert.Equal(New Date(2025, 1, 1), form.MonthCalendar1.SelectionStart)
+                               Assert.Equal(New Date(2025, 1, 31), form.MonthCalendar1.SelectionEnd)
+                               form.MonthCalendar1.SetSelectionRange(New Date(2025, 1, 5), New Date(2025, 1, 11))
+                               form.menuViewDay.PerformClick()
+                               Assert.Equal(New Date(2025, 1, 5), form.Schedule1.MaxDate)
                            End Using
                        End Sub)
     End Sub

@@ -63,7 +63,15 @@ Public Class DBCustomActionTests
                            Assert.Equal("The website name cannot be blank! Operation aborted!", Assert.Throws(Of ApplicationException)(Sub() Action(Database, "", "80").Install(New Hashtable)).Message)
                            Assert.Equal("The website port cannot be blank! Operation aborted!", Assert.Throws(Of ApplicationException)(Sub() Action(Database, "Site", "").Install(New Hashtable)).Message)
                            Assert.Equal("The database already exists. Operation aborted!", Assert.Throws(Of ApplicationException)(Sub() Action("master", "Site", "80").Install(New Hashtable)).Message)
-                           Assert.Equal("The database name cannot be blank! Operation aborted!", Assert.Throws(Of ApplicationException)(Sub() Action("", "", "").Uninstall(Nothing)).Message)
+                       End Sub)
+    End Sub
+
+    <Fact> Public Sub UninstallWithoutInstallConfigRemovesTheConnectionFileAndAsksNothing()
+        IO.File.WriteAllText(Path.Combine(Site, "bin", "connection.xml"), "<configuration/>")
+        FormRunner.Run(Sub(runner)
+                           Action("", "", "").Uninstall(Nothing)
+                           Assert.False(IO.File.Exists(Path.Combine(Site, "bin", "connection.xml")))
+                           Assert.Empty(runner.Messages)
                        End Sub)
     End Sub
 End Class
