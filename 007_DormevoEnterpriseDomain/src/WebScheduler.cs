@@ -39,7 +39,7 @@ namespace Dormevo.Enterprise.Domain
                 }
                 catch (Exception)
                 {
-                    return dataSet;
+                    throw;
                 }
                 UpdateAccounts(dataSet);
                 set2 = dataSet;

@@ -63,6 +63,7 @@ namespace Dormevo.Tests
             updated.Tables["Account"].Rows[0].Delete();
             Controller.UpdateAccounts(updated);
             Assert.Empty(Controller.GetAccountsByLogin(name, "secret").Tables["Account"].Rows);
+            Assert.Throws<NoNullAllowedException>(() => Controller.CreateAccount(null, "secret", "", "", DateTime.Today, ""));
         }
 
         [Fact]

@@ -278,9 +278,7 @@ namespace Dormevo.Enterprise.Domain.Framework
             }
             catch(Exception exc)
             {
-                // A null defaultValue throws NullReferenceException here, inside the catch block,
-                // so it is not wrapped.
-                throw new ColumnConstraintsViolatedException(dc.ColumnName + " value " + defaultValue.ToString() + " - default value setup failed.", exc);
+                throw new ColumnConstraintsViolatedException(dc.ColumnName + " value " + Convert.ToString(defaultValue) + " - default value setup failed.", exc);
             }
         }
 

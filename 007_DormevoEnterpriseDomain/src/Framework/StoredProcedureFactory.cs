@@ -128,15 +128,19 @@ namespace Dormevo.Enterprise.Domain.Framework
 		/// <summary>
 		/// The member name, e.g. "gb_RoomSelect", is both the cache key and the procedure name
 		/// passed to StoredProcedure. Renaming a member therefore changes which database procedure
-		/// is used. Every caller asking for the same member gets the same instance.
+		/// is used. Every caller asking for the same member gets the same instance; the lock keeps
+		/// concurrent requests from adding the same name twice.
 		/// </summary>
 		private StoredProcedure PrivateGetStoredProcedure(StoredProcedureName sp)
 		{
-			if(!mStoredProcedures.Contains(sp.ToString()))
+			lock(mStoredProcedures)
 			{
-				mStoredProcedures.Add(sp.ToString(), new StoredProcedure(sp.ToString()));
+				if(!mStoredProcedures.Contains(sp.ToString()))
+				{
+					mStoredProcedures.Add(sp.ToString(), new StoredProcedure(sp.ToString()));
+				}
+				return (StoredProcedure)mStoredProcedures[sp.ToString()];
 			}
-			return (StoredProcedure)mStoredProcedures[sp.ToString()];
 		}
 
 
