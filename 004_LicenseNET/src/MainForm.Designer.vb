@@ -80,6 +80,7 @@ Partial Class MainForm
         Me.lstDrive.Anchor = CType((System.Windows.Forms.AnchorStyles.Top Or System.Windows.Forms.AnchorStyles.Right), System.Windows.Forms.AnchorStyles)
         Me.lstDrive.Location = New System.Drawing.Point(328, 88)
         Me.lstDrive.Name = "lstDrive"
+        Me.lstDrive.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
         Me.lstDrive.Size = New System.Drawing.Size(72, 108)
         Me.lstDrive.TabIndex = 2
         '

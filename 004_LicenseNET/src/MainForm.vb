@@ -256,7 +256,7 @@ Public Class MainForm
     ''' </summary>
     ''' <param name="path">The path of the file to rewrite.</param>
     ''' <param name="key">The key to save.</param>
-    ''' <remarks>If it fails, the file is accidently deleted!</remarks>
+    ''' <remarks>The new file is written beside the old one first, so a failed write leaves the old file in place.</remarks>
     Public Sub ProcessFile(ByVal path As String, ByVal key As String)
 
         ' Any failure leaves the file uncounted and the search continues.
@@ -268,20 +268,22 @@ Public Class MainForm
             ' make the delete fail.
             file_info.Attributes = FileAttributes.Archive
 
-            'Delete the old file
-            File.Delete(path)
-
-            'Save the new text file
-            Dim s As New StreamWriter(path)
+            'Save the new text file beside the old one
+            Dim s As New StreamWriter(path & ".new")
             ' The file then holds only the key text, with no line break.
             s.Write(key)
             s.Close()
+
+            'Delete the old file and put the new one in its place
+            File.Delete(path)
+            File.Move(path & ".new", path)
 
             'File was written ok
             FileReplaceCount += 1
 
         Catch ex As Exception
-
+            ' While the old file is still there, the partly written new one is dropped.
+            If File.Exists(path) Then File.Delete(path & ".new")
         End Try
 
     End Sub
