@@ -44,7 +44,7 @@ namespace ToolboxInstallAction
 
                     if (dte != null)
                     {
-                        RegisterControls(dte, alreadyCreatedDTE, controls);
+                        return RegisterControls(dte, alreadyCreatedDTE, controls);
                     }
                     else
                     {
@@ -116,6 +116,11 @@ namespace ToolboxInstallAction
             {
                 System.Windows.Forms.MessageBox.Show(ex.ToString(), "Error!",
                     System.Windows.Forms.MessageBoxButtons.OK, MessageBoxIcon.Hand);
+                // An instance started here is quit after a failure too.
+                if (!alreadyCreatedDTE)
+                {
+                    dte.Quit();
+                }
             }
 
             return false;
