@@ -223,9 +223,9 @@ Public Class MainForm
        Me.txtDbLogin.Text = Me.txtDbLogin.Text.Trim()
        Me.txtDbPWD.Text = Me.txtDbPWD.Text.Trim()
        Me.txtDbVerify.Text = Me.txtDbVerify.Text.Trim()
-       ' Only server, database and login must be filled; an empty password passes. These checks
-       ' run with either option selected.
-       If Me.txtDbServer.Text = "" OrElse Me.txtDbName.Text = "" OrElse Me.txtDbLogin.Text = "" Then
+       ' With the separate fields selected, server, database and login must be filled; an empty
+       ' password passes. With the connection string selected these fields are disabled and not asked for.
+       If Me.optDb1.Checked AndAlso (Me.txtDbServer.Text = "" OrElse Me.txtDbName.Text = "" OrElse Me.txtDbLogin.Text = "") Then
            MsgBox("Neither the Server, Database name, or User name can be empty!", MsgBoxStyle.Exclamation, "Error!")
            Return False
        End If
@@ -487,7 +487,9 @@ Public Class MainForm
        Me.lvwMachine.Items.Add(serverName)
 
 
-       Me.cmdOK.PerformClick()
+       ' Called directly: during Load the form is not yet visible, and PerformClick on a button
+       ' that cannot be selected does nothing.
+       cmdOK_Click(Me.cmdOK, EventArgs.Empty)
 
 
    End Sub
