@@ -18,7 +18,6 @@ namespace Dormevo.Enterprise.Domain
         {
             AccountDataSet dataSet;
             DataRow row;
-            AccountDataSet set2;
             try
             {
                 dataSet = new AccountDataSet();
@@ -42,13 +41,12 @@ namespace Dormevo.Enterprise.Domain
                     throw;
                 }
                 UpdateAccounts(dataSet);
-                set2 = dataSet;
             }
             catch (Exception exception)
             {
                 throw exception;
             }
-            return set2;
+            return dataSet;
         }
 
         public static CategoryDataSet GetCategories(string accountId)

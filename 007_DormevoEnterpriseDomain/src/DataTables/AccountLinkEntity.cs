@@ -78,7 +78,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("account_link_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["account_link_guid"];
+                    DataColumn column = base.Columns["account_link_guid"];
                     base.ConstraintUnique(column, true);
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
@@ -100,7 +100,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("buddy_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["buddy_guid"];
+                    DataColumn column = base.Columns["buddy_guid"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
                 }

@@ -85,7 +85,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("appearance_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["appearance_guid"];
+                    DataColumn column = base.Columns["appearance_guid"];
                     base.ConstraintUnique(column, true);
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));

@@ -65,7 +65,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("appointment_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["appointment_guid"];
+                    DataColumn column = base.Columns["appointment_guid"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
                 }
@@ -86,7 +86,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("category_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["category_guid"];
+                    DataColumn column = base.Columns["category_guid"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
                 }

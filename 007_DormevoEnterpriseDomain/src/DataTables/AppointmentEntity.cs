@@ -82,7 +82,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("appointment_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["appointment_guid"];
+                    DataColumn column = base.Columns["appointment_guid"];
                     base.ConstraintUnique(column, true);
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
@@ -104,7 +104,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("start_date"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["start_date"];
+                    DataColumn column = base.Columns["start_date"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(DateTime));
                 }
@@ -125,7 +125,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("end_date"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["end_date"];
+                    DataColumn column = base.Columns["end_date"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(DateTime));
                 }

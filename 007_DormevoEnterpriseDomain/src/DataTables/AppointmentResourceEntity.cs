@@ -117,7 +117,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
                 //get column
                 if (base.Columns.Contains("appointment_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["appointment_guid"];
+                    DataColumn column = base.Columns["appointment_guid"];
                     //set to nullable or not nullable
                     base.ConstraintNullable(column, false);
                     // appointment_guid may arrive as either string or Guid, while resource_guid
@@ -143,7 +143,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
                 //get column
                 if (base.Columns.Contains("resource_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["resource_guid"];
+                    DataColumn column = base.Columns["resource_guid"];
                     //set to nullable or not nullable
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));

@@ -169,7 +169,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
                 {
                     // category_guid is made unique as well as non-null, so duplicate ids in a
                     // result make the constraint setup fail.
-                    DataColumn column = (DataColumn)base.Columns["category_guid"];
+                    DataColumn column = base.Columns["category_guid"];
                     //set to nullable or not nullable
                     base.ConstraintUnique(column, true);
                     base.ConstraintNullable(column, false);
@@ -194,7 +194,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
                 //get column
                 if (base.Columns.Contains("name"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["name"];
+                    DataColumn column = base.Columns["name"];
                     //set to nullable or not nullable
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
@@ -218,7 +218,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
                 //get column
                 if (base.Columns.Contains("color"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["color"];
+                    DataColumn column = base.Columns["color"];
                     //set to nullable or not nullable
                     base.ConstraintNullable(column, false);
                     // color must load as a non-null int.

@@ -69,7 +69,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("recurrence_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["recurrence_guid"];
+                    DataColumn column = base.Columns["recurrence_guid"];
                     base.ConstraintUnique(column, true);
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
@@ -91,7 +91,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("recurrence_type"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["recurrence_type"];
+                    DataColumn column = base.Columns["recurrence_type"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(int));
                 }

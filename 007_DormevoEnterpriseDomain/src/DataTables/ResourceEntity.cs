@@ -70,7 +70,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("resource_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["resource_guid"];
+                    DataColumn column = base.Columns["resource_guid"];
                     base.ConstraintUnique(column, true);
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
@@ -92,7 +92,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("name"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["name"];
+                    DataColumn column = base.Columns["name"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
                 }
@@ -113,7 +113,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("color"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["color"];
+                    DataColumn column = base.Columns["color"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(int));
                 }

@@ -69,7 +69,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("room_guid"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["room_guid"];
+                    DataColumn column = base.Columns["room_guid"];
                     base.ConstraintUnique(column, true);
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
@@ -91,7 +91,7 @@ namespace Dormevo.Enterprise.Domain.DataTables
             {
                 if (base.Columns.Contains("name"))
                 {
-                    DataColumn column = (DataColumn)base.Columns["name"];
+                    DataColumn column = base.Columns["name"];
                     base.ConstraintNullable(column, false);
                     base.ConstraintDataType(column, typeof(string));
                 }

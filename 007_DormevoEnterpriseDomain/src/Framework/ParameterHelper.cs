@@ -331,7 +331,7 @@ namespace Dormevo.Enterprise.Domain.Framework
 		/// </summary>
 		private IDbDataParameter ParameterReturnValue()
 		{
-			IDbDataParameter param = Parameter(
+			return Parameter(
 				RETURN_VALUE_NAME,
 				ParameterType.Integer,
 				4,
@@ -340,8 +340,6 @@ namespace Dormevo.Enterprise.Domain.Framework
 				String.Empty,
 				DataRowVersion.Current,
 				null);
-
-			return param;
 		}
 		private IDbDataParameter ParameterInputDataRowOriginal(string columnName,
 			ParameterType type,
@@ -523,7 +521,7 @@ namespace Dormevo.Enterprise.Domain.Framework
 		{
 			SqlParameter param = (SqlParameter)paramToClone;
 
-			SqlParameter returnParam = Parameter(param.ParameterName, 
+			return Parameter(param.ParameterName, 
 				param.SqlDbType, 
 				param.Size, 
 				param.Direction, 
@@ -533,8 +531,6 @@ namespace Dormevo.Enterprise.Domain.Framework
 				param.SourceColumn, 
 				param.SourceVersion, 
 				param.Value);
-
-			return returnParam;
 		}
 		/// <summary>
 		/// Translates the internal type code to its SqlDbType and fills in the remaining settings
@@ -551,7 +547,7 @@ namespace Dormevo.Enterprise.Domain.Framework
 			DataRowVersion rowVersion,
 			object inValue)
 		{
-			IDbDataParameter param = Parameter(parameterName, 
+			return Parameter(parameterName, 
 				GetSqlType(type), 
 				size, 
 				direction, 
@@ -561,7 +557,6 @@ namespace Dormevo.Enterprise.Domain.Framework
 				sourceColumn, 
 				rowVersion,
 				inValue);
-			return param;
 		}
 		private SqlParameter Parameter(string parameterName,
 			SqlDbType type,
@@ -574,7 +569,7 @@ namespace Dormevo.Enterprise.Domain.Framework
 			DataRowVersion rowVersion,
 			object inValue)
 		{
-			SqlParameter param = new SqlParameter(parameterName,
+			return new SqlParameter(parameterName,
 				type,
 				size,
 				direction,
@@ -584,8 +579,6 @@ namespace Dormevo.Enterprise.Domain.Framework
 				sourceColumn,
 				rowVersion,
 				inValue);
-
-			return param;
 		}
 
 		private SqlDbType GetSqlType(ParameterType genericType)
