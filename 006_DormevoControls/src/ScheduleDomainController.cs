@@ -96,9 +96,7 @@ namespace Dormevo.Controls
 		{
 			// Returns every schedule for the account with no date filter. Use the date-range
 			// overload to limit the rows.
-			DataSet ret = Dormevo.Enterprise.Domain.WebScheduler.GetSchedules(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetSchedules(accountId);
 		}
 
 		
@@ -128,9 +126,7 @@ namespace Dormevo.Controls
 			string	appointmentID
 			)
 		{
-			DataSet ret = Dormevo.Enterprise.Domain.WebScheduler.GetSchedules(accountId, appointmentID);
-
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetSchedules(accountId, appointmentID);
 		}
 
 
@@ -150,11 +146,7 @@ namespace Dormevo.Controls
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetRooms(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetRooms(accountId);
 		}
 
 		public DataSet GetRooms(
@@ -162,11 +154,7 @@ namespace Dormevo.Controls
 			string		roomId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetRooms(accountId, roomId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetRooms(accountId, roomId);
 		}
 
 		public void UpdateRooms(
@@ -183,11 +171,7 @@ namespace Dormevo.Controls
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetProviders(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetProviders(accountId);
 		}
 
 		public DataSet GetProviders(
@@ -195,11 +179,7 @@ namespace Dormevo.Controls
 			string		providerId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetProviders(accountId, providerId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetProviders(accountId, providerId);
 		}
 
 		public void UpdateProviders(
@@ -216,11 +196,7 @@ namespace Dormevo.Controls
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetResources(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetResources(accountId);
 		}
 
 		public DataSet GetResources(
@@ -228,11 +204,7 @@ namespace Dormevo.Controls
 			string		resourceId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetResources(accountId, resourceId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetResources(accountId, resourceId);
 		}
 
 		public void UpdateResources(
@@ -249,11 +221,7 @@ namespace Dormevo.Controls
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetCategories(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetCategories(accountId);
 		}
 
 		public DataSet GetCategories(
@@ -261,11 +229,7 @@ namespace Dormevo.Controls
 			string		categoryId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetCategories(accountId, categoryId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetCategories(accountId, categoryId);
 		}
 
 		public void UpdateCategories(
@@ -287,11 +251,7 @@ namespace Dormevo.Controls
 			string		notes
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.CreateAccount(name, password, email, config_xml, expiration, notes);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.CreateAccount(name, password, email, config_xml, expiration, notes);
 		}
 
 		public DataSet GetAccounts(
@@ -300,11 +260,7 @@ namespace Dormevo.Controls
 			string		password
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAccounts(accountId, name, password);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAccounts(accountId, name, password);
 		}
 
 		public DataSet GetAccountsByAccountId(
@@ -312,11 +268,7 @@ namespace Dormevo.Controls
 			string		password
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAccountsByAccountId(accountId, password);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAccountsByAccountId(accountId, password);
 		}
 
 		public DataSet GetAccountsByLogin(
@@ -324,11 +276,7 @@ namespace Dormevo.Controls
 			string		password
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAccountsByLogin(name, password);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAccountsByLogin(name, password);
 		}
 
 
@@ -350,33 +298,21 @@ namespace Dormevo.Controls
 		/// </summary>
 		public DataSet GetAccountLinks()
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAccountLinks();
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAccountLinks();
 		}
 
 		public DataSet GetAccountLinks(
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAccountLinks(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAccountLinks(accountId);
 		}
 
 		public DataSet GetAccountLinksByBuddy(
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAccountLinksByBuddy(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAccountLinksByBuddy(accountId);
 		}
 
 		/// <summary>
@@ -395,11 +331,7 @@ namespace Dormevo.Controls
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAppearances(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAppearances(accountId);
 		}
 
 		public DataSet GetAppearances(
@@ -407,11 +339,7 @@ namespace Dormevo.Controls
 			string		appearanceId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetAppearances(accountId, appearanceId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetAppearances(accountId, appearanceId);
 		}
 
 		public void UpdateAppearances(
@@ -428,11 +356,7 @@ namespace Dormevo.Controls
 			string		accountId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetRecurrences(accountId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetRecurrences(accountId);
 		}
 
 		public DataSet GetRecurrences(
@@ -440,11 +364,7 @@ namespace Dormevo.Controls
 			string		recurrenceId
 			)
 		{
-			DataSet ret = null;
-
-			ret = Dormevo.Enterprise.Domain.WebScheduler.GetRecurrences(accountId, recurrenceId);
-			
-			return ret;
+			return Dormevo.Enterprise.Domain.WebScheduler.GetRecurrences(accountId, recurrenceId);
 		}
 
 		public void UpdateRecurrences(
