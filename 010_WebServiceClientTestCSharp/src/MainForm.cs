@@ -306,10 +306,10 @@ namespace WebServiceClientTestCSharp
                 ScheduleArea area;
                 // Each area starts on the date used as StartTime and is given a length in minutes.
                 // This one is 480 minutes, covering 00:00–08:00.
-                area = Schedule1.ColoredAreaCollection.Add("", System.Drawing.Color.LightGreen, new DateTime(2000, 1, 1, 0, 0, 0), (int)(1 * 60 * 8));
+                area = Schedule1.ColoredAreaCollection.Add("", System.Drawing.Color.LightGreen, new DateTime(2000, 1, 1, 0, 0, 0), 1 * 60 * 8);
                 area.Appearance.BorderWidth = 0;
                 // 420 minutes from 17:00 runs to the end of the 24-hour day.
-                area = Schedule1.ColoredAreaCollection.Add("", System.Drawing.Color.LightGreen, new DateTime(2000, 1, 1, 17, 0, 0), (int)(1 * 60 * 7));
+                area = Schedule1.ColoredAreaCollection.Add("", System.Drawing.Color.LightGreen, new DateTime(2000, 1, 1, 17, 0, 0), 1 * 60 * 7);
                 area.Appearance.BorderWidth = 0;
                 Schedule1.Appearance.BackColor = System.Drawing.Color.White;
                 Schedule1.Appearance.BackColor2 = System.Drawing.Color.FromArgb(192, 255, 255);
@@ -401,8 +401,7 @@ namespace WebServiceClientTestCSharp
                 {
                     // Cancel keeps the form open. No closes without saving. Yes saves first, and
                     // SaveSchedule shows its own errors, so the close still goes ahead.
-                    DialogResult result = new DialogResult();
-                    result = MessageBox.Show("Do you wish to save this schedule?", "Save?", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question);
+                    DialogResult result = MessageBox.Show("Do you wish to save this schedule?", "Save?", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question);
                     switch (result)
                     {
                         case DialogResult.Cancel:
@@ -762,15 +761,15 @@ namespace WebServiceClientTestCSharp
         {
             // A missing node returns an empty string rather than null, so callers can test for ""
             // alone.
-            System.Xml.XmlNode xTmp = node.SelectSingleNode(key);
+            System.Xml.XmlNode xNode = node.SelectSingleNode(key);
 
-            if (xTmp == null)
+            if (xNode == null)
             {
                 return "";
             }
             else
             {
-                return xTmp.InnerText;
+                return xNode.InnerText;
             }
         }
 
@@ -779,12 +778,12 @@ namespace WebServiceClientTestCSharp
             try
             {
 
-                string strTmp = System.Windows.Forms.Application.ExecutablePath;
+                string path = System.Windows.Forms.Application.ExecutablePath;
                 // The parent of the executable path is its folder. The trailing backslash lets the
                 // file name be appended directly, so "C:\App" becomes "C:\App\connection.xml".
-                strTmp = new DirectoryInfo(strTmp).Parent.FullName;
-                if (!strTmp.EndsWith(@"\")) strTmp += @"\";
-                return strTmp;
+                path = new DirectoryInfo(path).Parent.FullName;
+                if (!path.EndsWith(@"\")) path += @"\";
+                return path;
 
             }
             catch (Exception ex)
@@ -814,9 +813,9 @@ namespace WebServiceClientTestCSharp
                 m_Changed = value;
 
                 //Update the form caption
-                string strTmp = "Dormevo Schedule.NET";
-                if (Changed) strTmp += "  (modified)";
-                this.Text = strTmp;
+                string caption = "Dormevo Schedule.NET";
+                if (Changed) caption += "  (modified)";
+                this.Text = caption;
             }
         }
 
@@ -852,18 +851,14 @@ namespace WebServiceClientTestCSharp
         }
         private System.DateTime MonthStart(System.DateTime dateValue)
         {
-            System.DateTime returnValue;
             // Steps back to day 1 of the same month. For day 17, this is AddDays(-16).
-            returnValue = dateValue.AddDays(- (dateValue.Day) + 1);
-            return returnValue;
+            return dateValue.AddDays(- (dateValue.Day) + 1);
         }
         private System.DateTime MonthEnd(System.DateTime dateValue)
         {
-            System.DateTime returnValue;
             // DaysInMonth handles month lengths and leap years, so February in a leap year ends on
             // the 29th.
-            returnValue = new DateTime(dateValue.Year, dateValue.Month, System.DateTime.DaysInMonth(dateValue.Year, dateValue.Month));
-            return returnValue;
+            return new DateTime(dateValue.Year, dateValue.Month, System.DateTime.DaysInMonth(dateValue.Year, dateValue.Month));
         }
         #endregion
 
