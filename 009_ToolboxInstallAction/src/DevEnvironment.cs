@@ -15,7 +15,7 @@ namespace ToolboxInstallAction
     /// </summary>
     internal class DevEnvironment
     {
-        internal static CultureInfo smenglish = CultureInfo.CreateSpecificCulture("en");
+        internal static CultureInfo englishCulture = CultureInfo.CreateSpecificCulture("en");
 
         internal DevEnvironment()
         {
@@ -189,7 +189,7 @@ namespace ToolboxInstallAction
             {
                 foreach (ToolBoxTab tmpTab in tabs)
                 {
-                    if (smenglish.CompareInfo.Compare(tmpTab.Name, tabName, CompareOptions.IgnoreCase) == 0)
+                    if (englishCulture.CompareInfo.Compare(tmpTab.Name, tabName, CompareOptions.IgnoreCase) == 0)
                     {
                         return tmpTab;
                     }

@@ -19,11 +19,11 @@ namespace ToolboxInstallAction
 			string tabName = Context.Parameters["tabname"] + "";
 			string fileName = Context.Parameters["filename"] + "";
 
-			VSControl AKGrid = new VSControl(tabName);
-			VSControl AKGridCell = new VSControl(fileName, tabName);
+			VSControl tab = new VSControl(tabName);
+			VSControl component = new VSControl(fileName, tabName);
 			// The tab entry is passed before the component so the tab exists when the component is
 			// added.
-			bool isOK = DevEnvironment.RegisterControls(DTEVersion.VS2003, AKGrid, AKGridCell);
+			DevEnvironment.RegisterControls(DTEVersion.VS2003, tab, component);
 		}
 	}
 }
