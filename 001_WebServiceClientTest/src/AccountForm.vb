@@ -167,10 +167,10 @@ Public Class AccountForm
         ' make sure name is unique
         txtName.Text = txtName.Text.Trim
         If lvwAccount.Items.Count <> 0 Then
-            Dim items As ListViewItem
-            For Each items In lvwAccount.Items
+            Dim item As ListViewItem
+            For Each item In lvwAccount.Items
                 ' The comparison ignores case, so "Admin" clashes with "admin".
-                If items.Text.ToLower.Equals(txtName.Text.ToLower) Then
+                If item.Text.ToLower.Equals(txtName.Text.ToLower) Then
                     e.Cancel = True
                     MsgBox("The name must be unique!", MsgBoxStyle.Exclamation + MsgBoxStyle.OkOnly, "Error!")
                 End If

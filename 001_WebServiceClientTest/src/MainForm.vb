@@ -423,14 +423,12 @@ Public Class MainForm
 
     Private Function MonthStart(ByVal dateValue As DateTime) As DateTime
         ' For day 17 this moves back 16 days to the 1st and keeps the time of day.
-        Dim d As DateTime = dateValue.AddDays(-dateValue.Day + 1)
-        Return d
+        Return dateValue.AddDays(-dateValue.Day + 1)
     End Function
 
     Private Function MonthEnd(ByVal dateValue As DateTime) As DateTime
         ' This builds the last day of the month at midnight, dropping any time of day.
-        Dim d As DateTime = New DateTime(dateValue.Year, dateValue.Month, DateTime.DaysInMonth(dateValue.Year, dateValue.Month))
-        Return d
+        Return New DateTime(dateValue.Year, dateValue.Month, DateTime.DaysInMonth(dateValue.Year, dateValue.Month))
     End Function
 
 #End Region

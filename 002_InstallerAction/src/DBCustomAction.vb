@@ -91,10 +91,10 @@ Imports System.Timers
         Get
             ' Get the full path of the assembly.
             Dim path As String = Context.Parameters("assemblypath")
-            Dim dir As FileInfo = New FileInfo(path)
+            Dim assemblyFile As FileInfo = New FileInfo(path)
 
             ' Get the parent of bin\.
-            path = dir.Directory.Parent.FullName
+            path = assemblyFile.Directory.Parent.FullName
             If Not path.EndsWith("\") Then
                 path += "\"
             End If

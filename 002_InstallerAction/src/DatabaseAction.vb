@@ -22,12 +22,12 @@ Public Class DatabaseAction
             'Read the embedded SQL script
             Dim asm As Assembly = Assembly.GetExecutingAssembly
 
-            Dim assName As Object = asm.GetName().Name()
-            If IsNumeric(assName.Substring(0, 1)) Then
-                assName = "_" & assName
+            Dim assemblyName As String = asm.GetName().Name()
+            If IsNumeric(assemblyName.Substring(0, 1)) Then
+                assemblyName = "_" & assemblyName
             End If
-            If Not name.StartsWith(assName) Then
-                name = assName + "." + name
+            If Not name.StartsWith(assemblyName) Then
+                name = assemblyName + "." + name
             End If
 
             Dim sqlStream As Stream = asm.GetManifestResourceStream(name)
@@ -64,12 +64,12 @@ Public Class DatabaseAction
             sql = New ArrayList  ' To hold strings
             'Read the embedded SQL script
             Dim asm As Assembly = Assembly.GetExecutingAssembly
-            Dim assName As Object = asm.GetName().Name()
-            If IsNumeric(assName.Substring(0, 1)) Then
-                assName = "_" & assName
+            Dim assemblyName As String = asm.GetName().Name()
+            If IsNumeric(assemblyName.Substring(0, 1)) Then
+                assemblyName = "_" & assemblyName
             End If
-            If Not name.StartsWith(assName) Then
-                name = assName + "." + name
+            If Not name.StartsWith(assemblyName) Then
+                name = assemblyName + "." + name
             End If
             Dim SqlStream As Stream = asm.GetManifestResourceStream(name)
             Dim reader As StreamReader = New StreamReader(SqlStream)

@@ -19,12 +19,12 @@ Public Class WebsiteAction
 
     Private Function GetScript(ByVal scriptName As String) As String
         Dim asm As Assembly = Assembly.GetExecutingAssembly
-        Dim assName As Object = asm.GetName().Name()
-        If IsNumeric(assName.Substring(0, 1)) Then
-            assName = "_" & assName
+        Dim assemblyName As String = asm.GetName().Name()
+        If IsNumeric(assemblyName.Substring(0, 1)) Then
+            assemblyName = "_" & assemblyName
         End If
-        If Not scriptName.StartsWith(assName) Then
-            scriptName = assName + "." + scriptName
+        If Not scriptName.StartsWith(assemblyName) Then
+            scriptName = assemblyName + "." + scriptName
         End If
         Dim vbsStream As Stream = asm.GetManifestResourceStream(scriptName & ".vbs")
         Dim reader As StreamReader = New StreamReader(vbsStream)

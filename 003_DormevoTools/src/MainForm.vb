@@ -160,36 +160,35 @@ Public Class MainForm
 
            Dim crypt As String
            If File.Exists(Me.FilePath & CRYPTFILE) Then
-               Dim doc As New XmlDocument
                Dim encrypter As New FileEncryption(ENCRYPTION_KEY)
                crypt = encrypter.DecryptFile(Me.FilePath & CRYPTFILE)
            End If
            ' Empty decrypted text also keeps the defaults.
            If crypt = "" Then Return True
 
-           Dim musicnodes As XmlDocument = New XmlDocument
-           musicnodes.LoadXml(crypt)
-           ServerKey = GetNodeValue(musicnodes, "//configuration/serverkey")
+           Dim configDoc As XmlDocument = New XmlDocument
+           configDoc.LoadXml(crypt)
+           ServerKey = GetNodeValue(configDoc, "//configuration/serverkey")
 
            'load database
-           Me.txtDbServer.Text = Me.GetNodeValue(musicnodes.DocumentElement, "//configuration/connection/server")
-           Me.txtDbName.Text = Me.GetNodeValue(musicnodes.DocumentElement, "//configuration/connection/name")
-           Me.txtDbLogin.Text = Me.GetNodeValue(musicnodes.DocumentElement, "//configuration/connection/login")
-           Me.txtDbPWD.Text = Me.GetNodeValue(musicnodes.DocumentElement, "//configuration/connection/password")
+           Me.txtDbServer.Text = Me.GetNodeValue(configDoc.DocumentElement, "//configuration/connection/server")
+           Me.txtDbName.Text = Me.GetNodeValue(configDoc.DocumentElement, "//configuration/connection/name")
+           Me.txtDbLogin.Text = Me.GetNodeValue(configDoc.DocumentElement, "//configuration/connection/login")
+           Me.txtDbPWD.Text = Me.GetNodeValue(configDoc.DocumentElement, "//configuration/connection/password")
            Me.txtDbVerify.Text = Me.txtDbPWD.Text
-           Dim s As String = Me.GetNodeValue(musicnodes.DocumentElement, "//configuration/connection/useconnectionstring")
+           Dim useConnectionString As String = Me.GetNodeValue(configDoc.DocumentElement, "//configuration/connection/useconnectionstring")
            ' A missing flag means connection values. Any text other than True or False makes
            ' Boolean.Parse throw.
-           If s = "" Then s = "False"
-           Me.optDb2.Checked = Boolean.Parse(s)
+           If useConnectionString = "" Then useConnectionString = "False"
+           Me.optDb2.Checked = Boolean.Parse(useConnectionString)
            Me.optDb1.Checked = Not Me.optDb2.Checked
            'connection string
            If Me.optDb2.Checked Then
-               Me.txtDbConnectionString.Text = Me.GetNodeValue(musicnodes.DocumentElement, "//configuration/connection/connectionstring")
+               Me.txtDbConnectionString.Text = Me.GetNodeValue(configDoc.DocumentElement, "//configuration/connection/connectionstring")
            End If
 
            'load machines
-           Dim nl As XmlNodeList = musicnodes.DocumentElement.SelectNodes("//configuration/client/machine")
+           Dim nl As XmlNodeList = configDoc.DocumentElement.SelectNodes("//configuration/client/machine")
            ' A machine node without a name child adds an empty row, because GetNodeValue returns
            ' "".
            For Each n As XmlNode In nl
