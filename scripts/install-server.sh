@@ -14,8 +14,8 @@ bash stubs/installer/register.sh "$run/server"
 bash stubs/iis/register.sh "$run/iis"
 site=$run/site
 mkdir -p "$site/bin"
-cp 008_Dormevo/src/EnterpriseServices.asmx 008_Dormevo/src/Global.asax 008_Dormevo/src/web.config "$site/"
-cp 008_Dormevo/src/bin/*.dll 002_InstallerAction/src/bin/Debug/InstallerAction.dll "$site/bin/"
+cp MeldaLix/EnterpriseServices.asmx MeldaLix/Global.asax MeldaLix/web.config "$site/"
+cp MeldaLix/bin/*.dll InstallerAction/bin/Debug/InstallerAction.dll "$site/bin/"
 
 server=""
 if ! (echo > /dev/tcp/127.0.0.1/1433) 2>/dev/null; then
@@ -25,7 +25,7 @@ if ! (echo > /dev/tcp/127.0.0.1/1433) 2>/dev/null; then
     for _ in $(seq 100); do (echo > /dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
 fi
 install=(mono stubs/installutil/bin/Debug/InstallUtil.exe /dbname=Dormevo /sitename=MeldaLix /siteport=9096 /login=sa /password=standin "$site/bin/InstallerAction.dll")
-tools=(mono 003_DormevoTools/src/bin/Debug/DormevoTools.exe dbserver:127.0.0.1 dbname:Dormevo dbuser:sa dbpwd:standin "webserver:$(hostname)")
+tools=(mono Dormevo.Tools/bin/Debug/DormevoTools.exe dbserver:127.0.0.1 dbname:Dormevo dbuser:sa dbpwd:standin "webserver:$(hostname)")
 if [ -n "${DISPLAY:-}" ]; then
     "${install[@]}"
     "${tools[@]}"
