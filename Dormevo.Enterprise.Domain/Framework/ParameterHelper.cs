@@ -142,7 +142,7 @@ namespace Dormevo.Enterprise.Domain.Framework
 			while (dr.Read())
 			{
 				//local variables we need to build the parameters
-				int col = 0;
+				int size = 0;
 				// The name is trimmed of leading '@' characters, e.g. "@StartDate" becomes
 				// "StartDate". The builders add the prefix back, so it is not doubled.
 				string paramName = dr[COLUMN_NAME_PARAM_NAME].ToString();
@@ -162,18 +162,18 @@ namespace Dormevo.Enterprise.Domain.Framework
 					|| paramType == ParameterType.Integer
 					|| paramType == ParameterType.Timestamp)
 				{
-					col = this.GetTypeSize(paramType);
+					size = this.GetTypeSize(paramType);
 				}
 				else 
 				{
-					col = (int)dr[COLUMN_NAME_DATA_LENGTH];
+					size = (int)dr[COLUMN_NAME_DATA_LENGTH];
 				}
 				
 
 				//add the paramater to the params
 				parameters.Add(BuildParameter(paramName,
 					paramType,
-					col,
+					size,
 					paramMode,
 					dataTableParameter));
 			}

@@ -174,8 +174,8 @@ namespace Dormevo.Enterprise.Domain.Framework
                 
                 try
                 {
-                    int rtVal = DatabaseHelper.ExecuteNonQuery(command);        
-                    if (rtVal == 0)
+                    int rowsAffected = DatabaseHelper.ExecuteNonQuery(command);        
+                    if (rowsAffected == 0)
                     {
                         throw new DBConcurrencyException(command.CommandText);
                     }
@@ -193,9 +193,9 @@ namespace Dormevo.Enterprise.Domain.Framework
             }
             else
             {
-                int rtVal = DatabaseHelper.ExecuteNonQuery(command);
+                int rowsAffected = DatabaseHelper.ExecuteNonQuery(command);
                     
-                if (rtVal == 0)
+                if (rowsAffected == 0)
                 {
                     throw new DBConcurrencyException(command.CommandText);
                 }
