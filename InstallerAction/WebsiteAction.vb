@@ -132,8 +132,7 @@ Public Class WebsiteAction
     End Function
     Public Function GetSiteInstance(ByVal name As String) As Integer
         Dim sites As Hashtable = GetWebsiteList()
-        Dim e As IEnumerable = sites.Keys
-        For Each s As String In e
+        For Each s As String In sites.Keys
             If s.ToLower = name.ToLower Then
                 Return CInt(sites.Item(s))
             End If

@@ -187,11 +187,11 @@ namespace ToolboxInstallAction
         {
             try
             {
-                foreach (ToolBoxTab tmpTab in tabs)
+                foreach (ToolBoxTab tab in tabs)
                 {
-                    if (englishCulture.CompareInfo.Compare(tmpTab.Name, tabName, CompareOptions.IgnoreCase) == 0)
+                    if (englishCulture.CompareInfo.Compare(tab.Name, tabName, CompareOptions.IgnoreCase) == 0)
                     {
-                        return tmpTab;
+                        return tab;
                     }
                 }
             }
